@@ -1,6 +1,6 @@
 Imports System.ComponentModel
 
-<DefaultEvent("SelectedIndexChanged"), DefaultProperty("SelectedItems")> _
+<DefaultEvent("SelectedListIndexChanged"), DefaultProperty("SelectedItems")> _
 Partial Public Class Browser
 
     Public Sub New()

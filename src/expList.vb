@@ -317,6 +317,27 @@ Public Class ExpList
 
 #Region " Constructor "
 
+  Public Sub New()
+    MyBase.New()
+    Me.components = New System.ComponentModel.Container
+    Me.ColumnHeaderName = New System.Windows.Forms.ColumnHeader
+    Me.ColumnHeaderName.Width = 150
+    Me.ColumnHeaderPath = New System.Windows.Forms.ColumnHeader
+    Me.ColumnHeaderSize = New System.Windows.Forms.ColumnHeader
+    Me.ColumnHeaderSize.TextAlign = HorizontalAlignment.Right
+    Me.ColumnHeaderType = New System.Windows.Forms.ColumnHeader
+    Me.ColumnHeaderModifyDate = New System.Windows.Forms.ColumnHeader
+    Me.ColumnHeaderModifyDate.Width = 140
+    SetupImageList()
+    SetupContextMenu()
+    Extensions = New String() {""}
+    ' No column is sorted yet.
+    m_sortColumn = -1
+    m_showhiddenEvent = New Threading.ManualResetEvent(True)
+    AllowDrop = True
+    SetColumns()
+  End Sub
+
   Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
     If disposing Then
       ' components owns the images ImageList, so it is disposed here too.
@@ -695,7 +716,7 @@ Public Class ExpList
 
 #Region " Navigation "
   ' activate the selected item
-  Private Sub lv1_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs)
+  Private Sub lv1_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ItemActivate
     ' Only the first selected item decides whether an event is raised or the items are opened.
     Dim item As CShItem = DirectCast(SelectedItems(0).Tag, CShItem)
 
@@ -764,7 +785,7 @@ Public Class ExpList
     Next
   End Sub
 
-  Private Sub expList_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+  Private Sub expList_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
     Select Case e.KeyCode
       Case Keys.F5
         If Not IsNothing(Me.ExplorerTree) Then
@@ -781,7 +802,7 @@ Public Class ExpList
 #End Region
 
 #Region " Sort "
-  Private Sub expList_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs)
+  Private Sub expList_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles Me.ColumnClick
     If e.Column = m_sortColumn Then
       Select Case m_SortOrder
         Case System.Windows.Forms.SortOrder.Ascending
@@ -833,6 +854,7 @@ Public Class ExpList
     End If
 
     'Set Item Sorter
+    m_SortOrder = sortorder
     Me.ListViewItemSorter = New ExpListComparer(columnIndex, Me.m_SortOrder, extender)
 
     ' Call the sort method to manually sort.
@@ -879,7 +901,7 @@ Public Class ExpList
 #End Region
 
 #Region " Drag & Drop "
-  Private Sub ExplorerListView_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+  Private Sub ExplorerListView_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
     ' Dropped files are only accepted when no tree or combo drives the list. They go through
     ' AddItem, so the filter and hidden-file rules apply.
     If Not IsNothing(ExplorerCombo) Or Not IsNothing(ExplorerTree) Then
@@ -895,7 +917,7 @@ Public Class ExpList
       Next
     End If
   End Sub
-  Private Sub ExplorerListView_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+  Private Sub ExplorerListView_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
     ' Leaving Effect unset when a source is linked refuses the drop.
     If Not IsNothing(ExplorerCombo) Or Not IsNothing(ExplorerTree) Then
       Exit Sub
