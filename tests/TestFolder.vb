@@ -23,6 +23,15 @@ Public MustInherit Class TestFolder
         Return DirectCast(form.Controls(0), Browser)
     End Function
 
+    ''' <summary>Shows the control alone on a window, as a host program would.</summary>
+    Protected Function Host(Of T As Control)(ByVal control As T) As T
+        Dim form As New Form
+        form.Controls.Add(control)
+        form.Show()
+        m_forms.Add(form)
+        Return control
+    End Function
+
     Protected Shared Function Find(ByVal owner As Control, ByVal name As String) As Control
         Return owner.Controls.Find(name, True)(0)
     End Function
