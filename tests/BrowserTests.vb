@@ -16,6 +16,8 @@ Public Class BrowserTests
         Assert.Equal(Root, browser.SelectedFolder.ShItem.Path)
         Assert.Equal(Path.GetFileName(Root), Find(browser, "expCB").Text)
         Assert.Equal(1, changed)
+        ' New folders are offered only for paths without "/".
+        Assert.False(Find(browser, "btnNew").Enabled)
         Assert.Equal("sub|a.dat|b.txt", Texts(list))
         Assert.Equal("|2 KB|6 Bytes", Texts(list, 1))
         Assert.Equal("File Folder|DAT File|TXT File", Texts(list, 2))

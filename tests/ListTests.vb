@@ -28,6 +28,22 @@ Public Class ListTests
     End Sub
 
     <Fact>
+    Public Sub TakesDroppedFilesOnlyWhenUnlinked()
+        Dim files As New DataObject(DataFormats.FileDrop, New String() {Make("a.txt", 1)})
+        Dim drop As New DragEventArgs(files, 0, 0, 0, DragDropEffects.Copy, DragDropEffects.None)
+        Dim linked As ExpList = Host(New ExpList)
+        linked.ExplorerCombo = Host(New ExpCombo)
+        Raise(linked, "OnDragEnter", drop)
+        Assert.Equal(DragDropEffects.None, drop.Effect)
+
+        Dim list As ExpList = Host(New ExpList)
+        Raise(list, "OnDragEnter", drop)
+        Assert.Equal(DragDropEffects.Copy, drop.Effect)
+        Raise(list, "OnDragDrop", drop)
+        Assert.Equal("a.txt", Texts(list))
+    End Sub
+
+    <Fact>
     Public Sub TreeDrivesTheList()
         Dim folder As String = Make("sub/")
         Dim inner As String = Make("sub/inner/")
