@@ -556,10 +556,11 @@ Partial Public Class Browser
                         Return
                     End If
                     ' Continues from the first missing row, adding each saved subfolder under the
-                    ' last item found.
+                    ' last item found; one that no longer exists ends in the Catch.
                     For i = i To dSet.Tables("Folders").Rows.Count - 1
                         Try
                             cString = CType(dSet.Tables("Folders").Rows(i)(0), String)
+                            lItem = Nothing
                             For Each lShItem In cItem.ShItem.GetDirectories(False)
                                 If lShItem.Path = cString Then
                                     lItem = New ExpComboItem(lShItem, cItem)

@@ -107,9 +107,11 @@ Public Class ExpCombo
 
     ''' <summary>
     ''' Selects the folder when it is listed; when it lies below a listed folder, adds the
-    ''' folders between, each under its parent, and selects it.
+    ''' folders between, each under its parent, and selects it. A folder that cannot be
+    ''' reached adds nothing.
     ''' </summary>
     Public Function SelectFolder(ByVal path As String) As Boolean
+        If path <> IO.Path.GetPathRoot(path) Then path = path.TrimEnd(IO.Path.DirectorySeparatorChar)
         Dim parent As ExpComboItem = Nothing
         For Each listed As ExpComboItem In Items
             If listed.ShItem.Path = path Then
@@ -124,15 +126,20 @@ Public Class ExpCombo
         If parent Is Nothing Then
             Return False
         End If
-        Do Until parent.ShItem.Path = path
-            Dim folder As CShItem = FindStep(parent.ShItem, path)
+        Dim folders As New ArrayList
+        Dim folder As CShItem = parent.ShItem
+        Do Until folder.Path = path
+            folder = FindStep(folder, path)
             If folder Is Nothing Then
                 Return False
             End If
+            folders.Add(folder)
+        Loop
+        For Each folder In folders
             Dim child As New ExpComboItem(folder, parent)
             AddItem(child, True)
             parent = child
-        Loop
+        Next
         SelectedItem = parent
         Return True
     End Function

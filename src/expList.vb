@@ -718,6 +718,7 @@ Public Class ExpList
   ' activate the selected item
   Private Sub lv1_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ItemActivate
     ' Only the first selected item decides whether an event is raised or the items are opened.
+    If SelectedItems.Count = 0 Then Exit Sub
     Dim item As CShItem = DirectCast(SelectedItems(0).Tag, CShItem)
 
 

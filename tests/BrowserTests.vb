@@ -71,6 +71,10 @@ Public Class BrowserJobTests
 
         browser.FolderOpenOnActivate = False
         browser.FileOpenOnActivate = False
+        Raise(list, "OnItemActivate", EventArgs.Empty)
+        Assert.Null(folderItem)
+        Assert.Null(fileItem)
+        Assert.Equal(Root, browser.SelectedFolder.ShItem.Path)
         list.Items(0).Selected = True
         Raise(list, "OnItemActivate", EventArgs.Empty)
         Assert.Same(list.Items(0), folderItem)

@@ -83,6 +83,10 @@ Public Class ListTests
         Assert.Equal(Path.GetFileName(Root) & "|a|x|c|deep|er", String.Join("|", combo.Items.Cast(Of Object)))
         Assert.Equal(5, combo.SelectedIndex)
         Assert.False(combo.SelectFolder(Path.GetTempPath()))
+        Assert.True(combo.SelectFolder(Path.Combine(Root, "c") & Path.DirectorySeparatorChar))
+        Assert.Equal(3, combo.SelectedIndex)
+        Assert.False(combo.SelectFolder(Path.Combine(Root, "a", "x", "none", "deeper")))
+        Assert.Equal(Path.GetFileName(Root) & "|a|x|c|deep|er", String.Join("|", combo.Items.Cast(Of Object)))
     End Sub
 
     <Fact>
