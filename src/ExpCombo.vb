@@ -111,7 +111,9 @@ Public Class ExpCombo
     ''' reached adds nothing.
     ''' </summary>
     Public Function SelectFolder(ByVal path As String) As Boolean
-        If path <> IO.Path.GetPathRoot(path) Then path = path.TrimEnd(IO.Path.DirectorySeparatorChar)
+        If path <> IO.Path.GetPathRoot(path) Then
+            path = path.TrimEnd(IO.Path.DirectorySeparatorChar)
+        End If
         Dim parent As ExpComboItem = Nothing
         For Each listed As ExpComboItem In Items
             If listed.ShItem.Path = path Then
