@@ -164,12 +164,12 @@ Public Class ExpList
     Description("Filter file types.")> _
   Public Property Extensions() As String()
     Set(ByVal Value As String())
-      ' Nothing, a Nothing first element, or a first element of "*" or "*.*" all become {""},
-      ' which Filter reads as "accept everything". Only the first element is checked for these
-      ' wildcards.
+      ' Nothing, an empty array, a Nothing first element, or a first element of "*" or "*.*"
+      ' all become {""}, which Filter reads as "accept everything". Only the first element is
+      ' checked for these wildcards.
       If IsNothing(Value) Then
         m_filter = New String() {""}
-      ElseIf IsNothing(Value(0)) Then
+      ElseIf Value.Length = 0 OrElse IsNothing(Value(0)) Then
         m_filter = New String() {""}
       ElseIf Value(0).Trim = "*" Or Value(0).Trim = "*.*" Then
         m_filter = New String() {""}
@@ -466,17 +466,23 @@ Public Class ExpList
     If url.LastIndexOf("%"c) = -1 Then
       Return url
     End If
+    Dim pos As Integer = -1
     While True
-      Dim pos As Integer = url.IndexOf("%"c)
+      pos = url.IndexOf("%"c, pos + 1)
       If pos = -1 Then
         Return url
+      End If
+      ' A "%" without two hex digits after it is not an escape and stays as it is.
+      If pos + 2 >= url.Length OrElse Not (Uri.IsHexDigit(url(pos + 1)) And Uri.IsHexDigit(url(pos + 2))) Then
+        Continue While
       End If
       Dim strCode As String = "&H" & url.Substring(pos + 1, 2)
       ' The "&H" prefix makes CByte read the two characters as hex, so "%20" becomes &H20 = 32
       ' and decodes to a space through ISO-8859-1.
       strCode = System.Text.Encoding.GetEncoding("ISO-8859-1").GetString(New Byte() {CByte(strCode)})
-      ' Replace swaps every copy of this escape at once, and the loop runs until no "%" remains.
-      url = url.Replace("%" & url.Substring(pos + 1, 2), strCode)
+      ' Only this escape is replaced and the search goes on after it, so a decoded "%" is not
+      ' decoded again.
+      url = url.Remove(pos, 3).Insert(pos, strCode)
     End While
   End Function
 #End Region

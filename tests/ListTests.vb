@@ -5,6 +5,7 @@ Public Class ListTests
     Public Sub StandaloneListAddsShowsAndRefreshes()
         Dim file As String = Make("a.txt", 10)
         Dim spaced As String = Make("x%20y.txt", 1)
+        Dim percent As String = Make("5%25zz%", 1)
         Dim folder As String = Make("sub/")
         Make("sub/s.txt", 1)
         Make("sub/deep/")
@@ -18,7 +19,8 @@ Public Class ListTests
 
         list.ShowPaths = True
         list.AddItem(spaced)
-        Assert.Equal(file & "|" & Path.Combine(Root, "x y.txt"), Texts(list, 1))
+        list.AddItem(percent)
+        Assert.Equal(file & "|" & Path.Combine(Root, "x y.txt") & "|" & Path.Combine(Root, "5%zz%"), Texts(list, 1))
 
         list.Items.Clear()
         list.FilesOnly = True
@@ -97,6 +99,8 @@ Public Class ListTests
             Assert.Equal({""}, list.Extensions)
         Next
         list.Extensions = Nothing
+        Assert.Equal({""}, list.Extensions)
+        list.Extensions = New String() {}
         Assert.Equal({""}, list.Extensions)
 
         Dim report As New CShItem(Make("Report.PDF", 1))
