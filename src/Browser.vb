@@ -117,9 +117,9 @@ Partial Public Class Browser
                     Me.Refresh()
                 Case Language.OperatingSystem
                     Me.expLV.Language = Language.OperatingSystem
-                    ' Takes the UI culture from the thread's CurrentCulture, the formatting
-                    ' culture, which can differ from the UI culture the thread started with.
-                    System.Threading.Thread.CurrentThread.CurrentUICulture = System.Globalization.CultureInfo.CurrentCulture
+                    ' Takes the UI culture of the operating system, not the formatting culture,
+                    ' which can differ from it.
+                    System.Threading.Thread.CurrentThread.CurrentUICulture = System.Globalization.CultureInfo.InstalledUICulture
                     SetLanguage()
                     Me.Refresh()
             End Select
@@ -622,6 +622,7 @@ Partial Public Class Browser
         m_fowardList = New ArrayList
         m_backList.Add(expCB.SelectedItem)
         CheckButtons()
+        Return True
     End Function
     Public Sub UpOne()
         Dim newSelectedItem As ExpComboItem = Me.expCB.SelectedFolder.Parent

@@ -269,8 +269,8 @@ Public Class ExpList
           SetLanguage()
           Me.Refresh()
         Case ExplorerControls.Language.OperatingSystem
-          ' OperatingSystem uses the current formatting culture as the UI culture.
-          System.Threading.Thread.CurrentThread.CurrentUICulture = CultureInfo.CurrentCulture
+          ' OperatingSystem uses the operating system's UI culture, not the formatting culture.
+          System.Threading.Thread.CurrentThread.CurrentUICulture = CultureInfo.InstalledUICulture
           SetLanguage()
           Me.Refresh()
       End Select
@@ -642,11 +642,12 @@ Public Class ExpList
         fltItems.Add(item)
       Else
 
-        ' A file is added once for every filter entry it matches, so repeated extensions list it
-        ' repeatedly.
+        ' A file is added once, at the first filter entry it matches, so repeated extensions
+        ' list it once.
         For i = 0 To m_filter.Length - 1
           If StrComp(item.DisplayName.ToLower.Substring(item.DisplayName.LastIndexOf("."c) + 1), m_filter(i).ToLower.Substring(m_filter(i).LastIndexOf("."c) + 1).Trim) = 0 Then
             fltItems.Add(item)
+            Exit For
           End If
         Next
       End If
@@ -1021,58 +1022,55 @@ Public Class ExpList
     ' Runs after the base paint so the hidden-item icons are drawn over what the list view has
     ' just painted.
     If m.Msg = 15 Then
-      ' Waits for the previous ShowHidden thread, which sets this event in its Finally block, so
-      ' only one repaint thread runs at a time. The event must start out signaled, or the first
-      ' paint blocks.
+      ' ShowHidden runs here on the control's own thread, as the handle, items and bounds need,
+      ' and sets this event in its Finally block. The event must start out signaled, or the
+      ' first paint blocks.
       m_showhiddenEvent.WaitOne()
-      Dim showHiddenThread As Threading.Thread
-      Dim start As New ThreadStart(AddressOf ShowHidden)
-      showHiddenThread = New Threading.Thread(start)
-      showHiddenThread.ApartmentState = ApartmentState.STA
       m_showhiddenEvent.Reset()
-      showHiddenThread.Start()
+      ShowHidden()
     End If
   End Sub
 
   Private Sub ShowHidden()
     Try
-      Dim graphic As Drawing.Graphics = Me.CreateGraphics()
-      Dim PHDC As IntPtr
-      Dim PHDC_large As IntPtr
-      Dim PHDC_icon As IntPtr
-      For Each listItem As ListViewItem In Items
+      ' Using disposes the graphics and the brush also when drawing throws.
+      Using graphic As Drawing.Graphics = Me.CreateGraphics(), brush As New Drawing.SolidBrush(Me.BackColor)
+        Dim PHDC As IntPtr
+        Dim PHDC_large As IntPtr
+        Dim PHDC_icon As IntPtr
+        For Each listItem As ListViewItem In Items
 
-        Dim item As CShItem = DirectCast(listItem.Tag, CShItem)
+          Dim item As CShItem = DirectCast(listItem.Tag, CShItem)
 
-        If item.IsHidden Then
-          Select Case Me.View
-            Case View.Details
-              ' The background is filled first to erase the normal icon, then the icon is drawn
-              ' again with ILD_SELECTED so hidden items look different.
-              graphic.FillRectangle(New Drawing.SolidBrush(Me.BackColor), New Drawing.Rectangle(listItem.Bounds.X + 4, listItem.Bounds.Y, 16, 16))
-              PHDC = graphic.GetHdc()
-              ImageList_DrawEx(SystemImageListManager.hSmallImageList, listItem.ImageIndex, PHDC, listItem.Bounds.X + 4, listItem.Bounds.Y, 0, 0, -1, 0, ILD_TRANSPARENT Or ILD_SELECTED)
-              graphic.ReleaseHdc(PHDC)
+          If item.IsHidden Then
+            Select Case Me.View
+              Case View.Details
+                ' The background is filled first to erase the normal icon, then the icon is drawn
+                ' again with ILD_SELECTED so hidden items look different.
+                graphic.FillRectangle(brush, New Drawing.Rectangle(listItem.Bounds.X + 4, listItem.Bounds.Y, 16, 16))
+                PHDC = graphic.GetHdc()
+                ImageList_DrawEx(SystemImageListManager.hSmallImageList, listItem.ImageIndex, PHDC, listItem.Bounds.X + 4, listItem.Bounds.Y, 0, 0, -1, 0, ILD_TRANSPARENT Or ILD_SELECTED)
+                graphic.ReleaseHdc(PHDC)
 
-            Case View.LargeIcon
-              ' The large icon is centered: X + Width / 2 - 16 puts a 32-pixel icon in the
-              ' middle of the item bounds.
-              graphic.FillRectangle(New Drawing.SolidBrush(Me.BackColor), New Drawing.Rectangle(CInt(listItem.Bounds.X + (listItem.Bounds.Width / 2) - 16), listItem.Bounds.Y + 2, ILD_IMAGE, ILD_IMAGE))
-              PHDC_large = graphic.GetHdc()
-              ImageList_DrawEx(SystemImageListManager.hLargeImageList, listItem.ImageIndex, PHDC_large, CInt(listItem.Bounds.X + (listItem.Bounds.Width / 2) - 16), listItem.Bounds.Y + 2, 0, 0, -1, 0, ILD_TRANSPARENT Or ILD_SELECTED)
-              graphic.ReleaseHdc(PHDC_large)
-            Case Else
-              graphic.FillRectangle(New Drawing.SolidBrush(Me.BackColor), New Drawing.Rectangle(listItem.Bounds.X, listItem.Bounds.Y, 16, 16))
-              PHDC_icon = graphic.GetHdc()
-              ImageList_DrawEx(SystemImageListManager.hSmallImageList, listItem.ImageIndex, PHDC_icon, listItem.Bounds.X, listItem.Bounds.Y, 0, 0, -1, 0, ILD_TRANSPARENT Or ILD_SELECTED)
-              graphic.ReleaseHdc(PHDC_icon)
-          End Select
+              Case View.LargeIcon
+                ' The large icon is centered: X + Width / 2 - 16 puts a 32-pixel icon in the
+                ' middle of the item bounds.
+                graphic.FillRectangle(brush, New Drawing.Rectangle(CInt(listItem.Bounds.X + (listItem.Bounds.Width / 2) - 16), listItem.Bounds.Y + 2, ILD_IMAGE, ILD_IMAGE))
+                PHDC_large = graphic.GetHdc()
+                ImageList_DrawEx(SystemImageListManager.hLargeImageList, listItem.ImageIndex, PHDC_large, CInt(listItem.Bounds.X + (listItem.Bounds.Width / 2) - 16), listItem.Bounds.Y + 2, 0, 0, -1, 0, ILD_TRANSPARENT Or ILD_SELECTED)
+                graphic.ReleaseHdc(PHDC_large)
+              Case Else
+                graphic.FillRectangle(brush, New Drawing.Rectangle(listItem.Bounds.X, listItem.Bounds.Y, 16, 16))
+                PHDC_icon = graphic.GetHdc()
+                ImageList_DrawEx(SystemImageListManager.hSmallImageList, listItem.ImageIndex, PHDC_icon, listItem.Bounds.X, listItem.Bounds.Y, 0, 0, -1, 0, ILD_TRANSPARENT Or ILD_SELECTED)
+                graphic.ReleaseHdc(PHDC_icon)
+            End Select
 
 
-        End If
-      Next
+          End If
+        Next
 
-      graphic.Dispose()
+      End Using
     Catch ex As Exception
       Debug.WriteLine(ex.Message)
     Finally
