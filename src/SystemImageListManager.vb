@@ -54,8 +54,8 @@ Public Class SystemImageListManager
 
     Private Shared Function MakeIcon(ByVal colour As Color, ByVal size As Integer) As Bitmap
         Dim icon As New Bitmap(size, size)
-        Using g As Graphics = Graphics.FromImage(icon)
-            g.FillRectangle(New SolidBrush(colour), 1, size \ 4, size - 3, size * 5 \ 8)
+        Using g As Graphics = Graphics.FromImage(icon), brush As New SolidBrush(colour)
+            g.FillRectangle(brush, 1, size \ 4, size - 3, size * 5 \ 8)
             g.DrawRectangle(Pens.Black, 1, size \ 4, size - 3, size * 5 \ 8)
         End Using
         Return icon

@@ -87,7 +87,6 @@ Public Class ExpList
 
   Friend WithEvents images As System.Windows.Forms.ImageList
 
-  Private m_showhiddenEvent As Threading.ManualResetEvent
 #End Region
 
   Friend WithEvents ColumnHeaderName As System.Windows.Forms.ColumnHeader
@@ -333,7 +332,6 @@ Public Class ExpList
     Extensions = New String() {""}
     ' No column is sorted yet.
     m_sortColumn = -1
-    m_showhiddenEvent = New Threading.ManualResetEvent(True)
     AllowDrop = True
     SetColumns()
   End Sub
@@ -1022,11 +1020,7 @@ Public Class ExpList
     ' Runs after the base paint so the hidden-item icons are drawn over what the list view has
     ' just painted.
     If m.Msg = 15 Then
-      ' ShowHidden runs here on the control's own thread, as the handle, items and bounds need,
-      ' and sets this event in its Finally block. The event must start out signaled, or the
-      ' first paint blocks.
-      m_showhiddenEvent.WaitOne()
-      m_showhiddenEvent.Reset()
+      ' ShowHidden runs here on the control's own thread, as the handle, items and bounds need.
       ShowHidden()
     End If
   End Sub
@@ -1073,9 +1067,6 @@ Public Class ExpList
       End Using
     Catch ex As Exception
       Debug.WriteLine(ex.Message)
-    Finally
-      ' Signaled even when drawing throws; otherwise the next WM_PAINT would wait forever.
-      m_showhiddenEvent.Set()
     End Try
   End Sub
 
