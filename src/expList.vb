@@ -95,8 +95,6 @@ Public Class ExpList
   Friend WithEvents ColumnHeaderType As System.Windows.Forms.ColumnHeader
   Friend WithEvents ColumnHeaderModifyDate As System.Windows.Forms.ColumnHeader
 
-  Private m_showHiddenThread As System.Threading.Thread
-
   Private testTime As DateTime
 
 #Region " Column Data "
@@ -420,7 +418,6 @@ Public Class ExpList
   End Sub
 
   Private Sub SetColumns()
-    Dim TrueValue As Boolean = True
     Me.Columns.Clear()
 
 
@@ -433,7 +430,7 @@ Public Class ExpList
                                                       Me.ColumnHeaderModifyDate})
 
         View = View.Details
-      Case TrueValue
+      Case True
         Me.Columns.Clear()
         Me.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.ColumnHeaderName, _
                                                       Me.ColumnHeaderPath})
@@ -917,7 +914,6 @@ Public Class ExpList
     If e.Data.GetDataPresent(DataFormats.FileDrop) Then
       Dim i As Integer
       Dim sFiles As String() = CType(e.Data.GetData(DataFormats.FileDrop), String())
-      Dim droppedItems As New ArrayList
       For i = 0 To sFiles.Length - 1
         AddItem(sFiles(i))
       Next
@@ -1019,7 +1015,7 @@ Public Class ExpList
 
     ' Runs after the base paint so the hidden-item icons are drawn over what the list view has
     ' just painted.
-    If m.Msg = 15 Then
+    If m.Msg = WM_PAINT Then
       ' ShowHidden runs here on the control's own thread, as the handle, items and bounds need.
       ShowHidden()
     End If
@@ -1049,7 +1045,7 @@ Public Class ExpList
               Case View.LargeIcon
                 ' The large icon is centered: X + Width / 2 - 16 puts a 32-pixel icon in the
                 ' middle of the item bounds.
-                graphic.FillRectangle(brush, New Drawing.Rectangle(CInt(listItem.Bounds.X + (listItem.Bounds.Width / 2) - 16), listItem.Bounds.Y + 2, ILD_IMAGE, ILD_IMAGE))
+                graphic.FillRectangle(brush, New Drawing.Rectangle(CInt(listItem.Bounds.X + (listItem.Bounds.Width / 2) - 16), listItem.Bounds.Y + 2, 32, 32))
                 PHDC_large = graphic.GetHdc()
                 ImageList_DrawEx(SystemImageListManager.hLargeImageList, listItem.ImageIndex, PHDC_large, CInt(listItem.Bounds.X + (listItem.Bounds.Width / 2) - 16), listItem.Bounds.Y + 2, 0, 0, -1, 0, ILD_TRANSPARENT Or ILD_SELECTED)
                 graphic.ReleaseHdc(PHDC_large)
