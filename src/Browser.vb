@@ -545,7 +545,7 @@ Partial Public Class Browser
                             End If
                         End While
                         If foundIndex < expCB.Items.Count Then
-                            cItem = CType((expCB.Items(foundIndex)), ExpComboItem)
+                            cItem = CType(expCB.Items(foundIndex), ExpComboItem)
                         Else
                             Exit For
                         End If
@@ -636,7 +636,7 @@ Partial Public Class Browser
         m_navigate = True
         ' The selection change appends this item to the back list through the handler, so here it
         ' only has to leave the forward list.
-        expCB.SelectedIndex = expCB.Items.IndexOf(CType(m_fowardList(m_fowardList.Count - 1), ExpComboItem))
+        expCB.SelectedIndex = expCB.Items.IndexOf(m_fowardList(m_fowardList.Count - 1))
         m_fowardList.RemoveAt(m_fowardList.Count - 1)
         CheckButtons()
     End Sub
@@ -648,13 +648,13 @@ Partial Public Class Browser
         End If
         ' The last back-list entry is always the current folder; it moves to the forward list
         ' before the selection changes.
-        Dim tem As ExpComboItem = CType(m_backList(m_backList.Count - 1), ExpComboItem)
+        Dim currentItem As ExpComboItem = CType(m_backList(m_backList.Count - 1), ExpComboItem)
         m_backList.RemoveAt(m_backList.Count - 1)
-        m_fowardList.Add(tem)
+        m_fowardList.Add(currentItem)
         ' Set before the selection changes so the change handler keeps the forward list; the
         ' handler resets it.
         m_navigate = True
-        expCB.SelectedIndex = expCB.Items.IndexOf(CType(m_backList(m_backList.Count - 1), ExpComboItem))
+        expCB.SelectedIndex = expCB.Items.IndexOf(m_backList(m_backList.Count - 1))
         ' When the index changes, expCB_SelectedIndexChanged appends the newly selected item to
         ' the back list again; this removes that copy so the previous folder is the last entry
         ' only once.

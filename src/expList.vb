@@ -381,9 +381,9 @@ Public Class ExpList
     Me.open.Index = 0
     Me.spacer1.Index = 1
     Me.selectAll.Index = 2
-    Me.clearAll.index = 3
-    Me.spacer2.index = 4
-    Me.viewMenu.index = 5
+    Me.clearAll.Index = 3
+    Me.spacer2.Index = 4
+    Me.viewMenu.Index = 5
 
     Me.viewMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.details, Me.list, Me.icons})
 
@@ -718,7 +718,7 @@ Public Class ExpList
 
 #Region " Navigation "
   ' activate the selected item
-  Private Sub lv1_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ItemActivate
+  Private Sub expList_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ItemActivate
     ' Only the first selected item decides whether an event is raised or the items are opened.
     If SelectedItems.Count = 0 Then Exit Sub
     Dim item As CShItem = DirectCast(SelectedItems(0).Tag, CShItem)
