@@ -3,7 +3,6 @@
 Imports System.IO
 Imports System.ComponentModel
 Imports System.Globalization
-Imports System.Threading
 Imports System.Resources
 Imports System.Runtime.InteropServices
 
